@@ -132,7 +132,7 @@ Module MainModule
     End Function
     Public Function makeAPPdate(ByVal strDate As String) As String
         ' Empty input yields today's date, zero-padded.
-        If Len(strDate) = 0 Then Return Year(Now) & "-" & CStr(Month(Now)).PadLeft(2, "0"c) & "-" & CStr(Day(Now)).PadLeft(2, "0"c)
+        If Len(strDate) = 0 Then Return Year(Now) & "-" & CStr(Month(Now)).PadLeft(2, "0"c) & "-" & CStr(DateAndTime.Day(Now)).PadLeft(2, "0"c)
 
         Return Left(strDate, 4) & "-" & Mid(strDate, 5, 2) & "-" & Right(strDate, 2)
     End Function

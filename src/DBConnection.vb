@@ -1,8 +1,9 @@
 Imports System.Data.OleDb
 
 ''' <summary>
-''' Wraps one OLE DB connection to the Jet database file in the application folder. Every query and
-''' update runs on the connection opened by Connect, and none of them close it.
+''' Wraps one OLE DB connection to a Jet database file, the one given or else the one in the
+''' application folder. Every query and update runs on the connection opened by Connect, and none
+''' of them close it.
 ''' </summary>
 Public Class DBConnection
     ' Declaration of OLE DB Connectivity components 
@@ -15,7 +16,7 @@ Public Class DBConnection
     ' Constructor
     Sub New(ByVal strDatabase As String, ByVal strWorkgroup As String)
         '' create an instance of OleDbConnection object 
-        OleDbString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & System.AppDomain.CurrentDomain.BaseDirectory & "\" & "VelsarixData.mdb"
+        OleDbString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strDatabase & ";Jet OLEDB:Database Password=YOUR_DB_PASSWORD"
     End Sub
 
     ''' <summary>
@@ -85,8 +86,8 @@ Public Class DBConnection
     ''' <remarks></remarks>
     Public Function Query(ByVal sql As String) As DataTable
 
-        ' Any error, whether a closed connection or bad SQL, yields an empty DataTable with no
-        ' columns. Callers that read Rows(0) will then throw.
+        ' Any error, whether a closed connection or bad SQL, is shown in a message box and yields an
+        ' empty DataTable with no columns. Callers that read Rows(0) will then throw.
         Return QueryOleDB(sql)
 
 
@@ -115,6 +116,7 @@ Public Class DBConnection
             Dim dt As DataTable = ds.Tables(0)
             Return dt
         Catch ex As Exception
+            MsgBox(ex.Message & vbNewLine & sql)
             Return New DataTable
         Finally
         End Try
@@ -132,7 +134,8 @@ Public Class DBConnection
             ds.Tables(0).TableName = strName
             Return ds
         Catch ex As Exception
-            ' On failure the DataSet carries the name but has no tables.
+            ' On failure the error is shown and the DataSet carries the name but has no tables.
+            MsgBox(ex.Message & vbNewLine & sql)
             Return New DataSet(strName)
         Finally
         End Try

@@ -68,17 +68,17 @@ Public Class frMain
             Dim fName As String
             Dim email As String
             Dim fullPath As String
-            ' Slashes in the date text become dashes so the date can serve as a folder name and
-            ' part of the file name.
+            ' The date is taken without its time, and slashes in its text become dashes, so the date
+            ' can serve as a folder name and part of the file name.
             With CrExportOptions
 
                 .ExportFormatType = ExportFormatType.PortableDocFormat
                 .ExportDestinationType = ExportDestinationType.DiskFile
                 ' Set the disk file options and export.
-                fName = inv!dteInvoiceDate.ToString.Replace("/", "-")
-                email = inv!strAccountsEmail
-                ' An empty address files the PDF under Not Emailed. Any other value goes under
-                ' Emailed, even one without "@", but it is only mailed when it contains "@".
+                fName = CDate(inv!dteInvoiceDate).ToShortDateString.Replace("/", "-")
+                email = Nz(inv!strAccountsEmail, "")
+                ' An empty or null address files the PDF under Not Emailed. Any other value goes
+                ' under Emailed, even one without "@", but it is only mailed when it contains "@".
                 If email = "" Then
                     path = System.AppDomain.CurrentDomain.BaseDirectory & "Invoices\" & fName & "\Not Emailed\"
                 Else
@@ -149,7 +149,6 @@ Public Class frMain
         Else
             disableApp()
         End If
-        enableApp()
     End Sub
 
     Private Sub enableApp()
@@ -217,7 +216,7 @@ Public Class frMain
         Dim dt As DataTable = db.Query(sql)
         ' The folders shown use the latest invoice date. Invoices with an earlier date are written
         ' under their own date folder.
-        strDate = dt.Rows(0).Item("strDate").ToString.Replace("/", "-")
+        strDate = If(IsDBNull(dt.Rows(0).Item("strDate")), "", CDate(dt.Rows(0).Item("strDate")).ToShortDateString.Replace("/", "-"))
         ' + binds before &, so the counts are added as numbers. For example, 3 with email and 2
         ' without give "export 5 invoices".
         Label1.Text = "Clicking the export button will export " & dt.Rows(0).Item("CountWithEmail") + dt.Rows(0).Item("CountWithoutEmail") & " invoices. " & vbNewLine & vbNewLine _

@@ -1,12 +1,12 @@
 Public Class DBConnectionTests
     <Fact>
-    Public Sub QueriesReturnTheRowsOrAnEmptyTableOnBadSql()
+    Public Sub QueriesReturnTheRowsOrShowTheErrorAndAnEmptyTableOnBadSql()
         Dim db = TestDatabase.Connect()
         Dim dt = db.Query("SELECT strSurname FROM tmpInvoice ORDER BY InvoiceIR")
         Assert.Equal({"Smith", "Jones", "Brown"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
         Assert.Equal(3, db.query_return_ds("tOwner", "SELECT * FROM tOwner").Tables("tOwner").Rows.Count)
-        Assert.Equal(0, db.Query("SELECT strNothing FROM tNowhere").Columns.Count)
-        Assert.Equal(0, db.query_return_ds("tOwner", "SELECT strNothing FROM tNowhere").Tables.Count)
+        Assert.Equal(1, DismissDialogs(Sub() Assert.Equal(0, db.Query("SELECT strNothing FROM tNowhere").Columns.Count)))
+        Assert.Equal(1, DismissDialogs(Sub() Assert.Equal(0, db.query_return_ds("tOwner", "SELECT strNothing FROM tNowhere").Tables.Count)))
     End Sub
 
     <Fact>

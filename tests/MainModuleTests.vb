@@ -1,14 +1,20 @@
 Public Class MainModuleTests
     <Fact>
-    Public Sub StartSystemOpensTheDatabaseOnlyWhenDbIniNamesAFile()
+    Public Sub StartSystemOpensTheDatabaseThatDbIniNamesOnlyWhenItExists()
         Dim ini As String = Path.Combine(Application.StartupPath, "DB.ini")
         Dim ini2 As String = Path.Combine(Application.StartupPath, "DB2.ini")
-        Dim file As String = TestDatabase.Create()
+        Dim file As String = Path.Combine(Base, "Other.mdb")
+        IO.File.Copy(TestDatabase.Create(), file, True)
+        ' The file beside the program differs from the one that DB.ini names.
+        Dim beside As New DBConnection()
+        beside.Connect()
+        beside.Execute("DELETE FROM tSystem")
+        beside.Close()
         Try
             IO.File.WriteAllText(ini2, "")
             IO.File.WriteAllText(ini, file)
             Assert.Equal(0, StartSystem())
-            Assert.Equal(ConnectionState.Open, MainModule.db.connState())
+            Assert.Equal(1, MainModule.db.Query("SELECT * FROM tSystem").Rows.Count)
             IO.File.WriteAllText(ini, file & ".missing")
             Assert.Equal(2, StartSystem())
         Finally

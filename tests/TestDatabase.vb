@@ -17,6 +17,22 @@ Friend Module TestDatabase
         Return file
     End Function
 
+    ' Runs action, closing each message box that it opens, and returns how many there were.
+    Friend Function DismissDialogs(ByVal action As Action) As Integer
+        Dim count As Integer = 0
+        Using t As New Timer With {.Interval = 50}
+            AddHandler t.Tick, Sub()
+                                   For Each dialog In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToList()
+                                       count += 1
+                                       dialog.Close()
+                                   Next
+                               End Sub
+            t.Start()
+            action()
+        End Using
+        Return count
+    End Function
+
     Friend Function Connect() As DBConnection
         Create()
         Dim db As New DBConnection()

@@ -6,10 +6,7 @@ Public Class MainModuleTests
         Dim file As String = Path.Combine(Base, "Other.mdb")
         IO.File.Copy(TestDatabase.Create(), file, True)
         ' The file beside the program differs from the one that DB.ini names.
-        Dim beside As New DBConnection()
-        beside.Connect()
-        beside.Execute("DELETE FROM tSystem")
-        beside.Close()
+        TestDatabase.Connect().Execute("DELETE FROM tSystem")
         Try
             IO.File.WriteAllText(ini2, "")
             IO.File.WriteAllText(ini, file)

@@ -212,7 +212,6 @@ Public Class DBConnection
 
         Try
             Dim da As New OleDbDataAdapter
-            Dim ds As New DataSet
             ' The select text is built from dt.TableName, so that name must be a table in the
             ' database. The command builder derives the INSERT, UPDATE and DELETE commands from
             ' it, which needs a primary key in that table.
@@ -236,7 +235,6 @@ Public Class DBConnection
     Public Function UpdateOleDB(ByVal dt As DataTable, ByVal sql As String) As Boolean
         Try
             Dim da As New OleDbDataAdapter
-            Dim ds As New DataSet
             da.SelectCommand = New System.Data.OleDb.OleDbCommand(sql, OledbConn)
             ' The builder only reads the table and key columns from sql, so sql must select from
             ' the single table being changed. Only the rows in dt are written.

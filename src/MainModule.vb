@@ -104,7 +104,6 @@ Module MainModule
         Dim rowDefault As DataRow
         rowDefault = dt.NewRow()
         rowDefault(valueField) = 0
-        Dim strWord As String = Left(strDescription, 1)
         rowDefault(displayField) = "All " & strDescription
 
         dt.Rows.InsertAt(rowDefault, 0)

@@ -182,7 +182,7 @@ Public Class frMain
             newMail = CType(ol.CreateItem(Outlook.OlItemType.olMailItem), Outlook.MailItem)
 
             ' We use the Outbox as the target; feel free to change if need be
-            Dim inboxFolder As Outlook.MAPIFolder = olNs.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderOutbox)
+            Dim outboxFolder As Outlook.MAPIFolder = olNs.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderOutbox)
 
             ' Compose the message
             With newMail
